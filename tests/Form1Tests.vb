@@ -1,3 +1,5 @@
+Imports System.IO
+Imports NAudio.Wave
 Imports WindowsApplication1
 
 Public Class Form1Tests
@@ -12,6 +14,35 @@ Public Class Form1Tests
         End Function
     End Class
 
+    Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control).SelectMany(Function(c) AllControls(c).Prepend(c))
+    End Function
+
+    ' Answers the next file dialog: the file name (if any) into its focused box, then the button with that caption.
+    Private Shared Sub Answer(fileName As String, button As String)
+        Dim timer As New Timer With {.Interval = 300}
+        AddHandler timer.Tick,
+            Sub()
+                For Each dialog As Form In Application.OpenForms
+                    If TypeOf dialog Is Form1 Then Continue For
+                    timer.Dispose()
+                    Dim controls = AllControls(dialog)
+                    If fileName IsNot Nothing Then controls.OfType(Of ComboBox).First(Function(c) c.Focused).Text = fileName
+                    controls.OfType(Of Button).First(Function(b) b.Text = button).PerformClick()
+                    Exit For
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    Private Shared Sub Pump(milliseconds As Integer)
+        Dim until = Date.Now.AddMilliseconds(milliseconds)
+        While Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
     <Fact>
     Sub StartMakesForm1WithItsResources()
         Dim form As Form = New Start().MakeMainForm()
@@ -22,6 +53,50 @@ Public Class Form1Tests
         Assert.Equal(16, form.Icon.Width)
         Assert.Equal("● Запись", CType(form, Form1).Button1.Text)
         form.Close()
+    End Sub
+
+    <Fact>
+    Sub RecordingWritesWhatTheMicrophoneHears()
+        Dim heard = Enumerable.Range(0, 400000).Select(Function(i) CByte(i Mod 251)).ToArray()
+        Dim mic = Path.GetTempFileName()
+        File.WriteAllBytes(mic, heard)
+        Environment.SetEnvironmentVariable("STUB_MIC", mic)
+        Dim wav = Path.Combine(Path.GetTempPath(), "recording.wav")
+        File.Delete(wav)
+        Using form As New Form1
+            form.Show()
+            Answer(wav, "Save")
+            form.Button1.PerformClick()
+            Assert.Equal("■ Стоп", form.Button1.Text)
+            Assert.False(form.Button2.Enabled)
+            Pump(1000)
+            form.Button1.PerformClick()
+            Pump(300)
+            Assert.Equal("● Запись", form.Button1.Text)
+            Assert.True(form.Button2.Enabled)
+        End Using
+        Using reader As New WaveFileReader(wav)
+            Assert.Equal(New WaveFormat(44100, 16, 1), reader.WaveFormat)
+            Dim data(CInt(reader.Length) - 1) As Byte
+            reader.Read(data, 0, data.Length)
+            Assert.NotEmpty(data)
+            Assert.Equal(heard.Take(data.Length), data)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub CancelledSaveDialogRecordsNothing()
+        Dim wav = Path.Combine(Path.GetTempPath(), "cancelled.wav")
+        File.Delete(wav)
+        Using form As New Form1
+            form.Show()
+            Answer(wav, "Cancel")
+            form.Button1.PerformClick()
+            Pump(300)
+            Assert.False(File.Exists(wav))
+            Assert.Equal("● Запись", form.Button1.Text)
+            Assert.True(form.Button2.Enabled)
+        End Using
     End Sub
 
 End Class
