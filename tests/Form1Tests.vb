@@ -55,6 +55,30 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    <Fact>
+    Sub ScrollBarStepsTheVolumeOnceEachWay()
+        Dim volume = Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("STUB_VOLUME", volume)
+        Using form As New Form1
+            form.Show()
+            Dim scroll =
+                Sub(value As Integer)
+                    form.VScrollBar1.Value = value
+                    GetType(ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                        Invoke(form.VScrollBar1, {New ScrollEventArgs(ScrollEventType.ThumbPosition, value)})
+                End Sub
+            scroll(40)
+            Assert.Equal("", File.ReadAllText(volume))
+            scroll(50)
+            Assert.Equal("52", File.ReadAllText(volume))
+            File.WriteAllText(volume, "")
+            scroll(50)
+            Assert.Equal("", File.ReadAllText(volume))
+            scroll(30)
+            Assert.Equal("50", File.ReadAllText(volume))
+        End Using
+    End Sub
+
 End Class
 
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
@@ -182,6 +206,30 @@ End Class
             Assert.Equal(0, New FileInfo(speaker).Length)
             Assert.Equal("► Воспроизведение", form.Button2.Text)
             Assert.True(form.Button1.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub ScrollBarStepsTheVolumeOnceEachWay()
+        Dim volume = Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("STUB_VOLUME", volume)
+        Using form As New Form1
+            form.Show()
+            Dim scroll =
+                Sub(value As Integer)
+                    form.VScrollBar1.Value = value
+                    GetType(ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                        Invoke(form.VScrollBar1, {New ScrollEventArgs(ScrollEventType.ThumbPosition, value)})
+                End Sub
+            scroll(40)
+            Assert.Equal("", File.ReadAllText(volume))
+            scroll(50)
+            Assert.Equal("52", File.ReadAllText(volume))
+            File.WriteAllText(volume, "")
+            scroll(50)
+            Assert.Equal("", File.ReadAllText(volume))
+            scroll(30)
+            Assert.Equal("50", File.ReadAllText(volume))
         End Using
     End Sub
 
