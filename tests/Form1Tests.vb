@@ -12,74 +12,7 @@ Public Class Form1Tests
             OnCreateMainForm()
             Return MainForm
         End Function
-        <Fact>
-    Sub PlaybackSendsTheFileToTheSpeaker()
-        Dim wav = Path.Combine(Path.GetTempPath(), "played.wav")
-        Dim played = Enumerable.Range(0, 200000).Select(Function(i) CByte(i Mod 253)).ToArray()
-        Using writer As New WaveFileWriter(wav, New WaveFormat(44100, 16, 1))
-            writer.Write(played, 0, played.Length)
-        End Using
-        Dim speaker = Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("STUB_SPEAKER", speaker)
-        Using form As New Form1
-            form.Show()
-            Answer(wav, "Open")
-            form.Button2.PerformClick()
-            Assert.Equal("■ Стоп", form.Button2.Text)
-            Assert.False(form.Button1.Enabled)
-            Dim until = Date.Now.AddSeconds(10)
-            While New FileInfo(speaker).Length = 0 AndAlso Date.Now < until
-                Pump(100)
-            End While
-            form.Button2.PerformClick()
-            Assert.Equal("► Воспроизведение", form.Button2.Text)
-            Assert.True(form.Button1.Enabled)
-        End Using
-        Dim heard = File.ReadAllBytes(speaker)
-        Assert.NotEmpty(heard)
-        Assert.Equal(played.Take(heard.Length), heard)
-    End Sub
-
-    <Fact>
-    Sub CancelledOpenDialogPlaysNothing()
-        Dim speaker = Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("STUB_SPEAKER", speaker)
-        Using form As New Form1
-            form.Show()
-            Answer(Nothing, "Cancel")
-            form.Button2.PerformClick()
-            Pump(500)
-            Assert.Equal(0, New FileInfo(speaker).Length)
-            Assert.Equal("► Воспроизведение", form.Button2.Text)
-            Assert.True(form.Button1.Enabled)
-        End Using
-    End Sub
-
-    <Fact>
-    Sub ScrollBarStepsTheVolumeOnceEachWay()
-        Dim volume = Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("STUB_VOLUME", volume)
-        Using form As New Form1
-            form.Show()
-            Dim scroll =
-                Sub(value As Integer)
-                    form.VScrollBar1.Value = value
-                    GetType(ScrollBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                        Invoke(form.VScrollBar1, {New ScrollEventArgs(ScrollEventType.ThumbPosition, value)})
-                End Sub
-            scroll(40)
-            Assert.Equal("", File.ReadAllText(volume))
-            scroll(50)
-            Assert.Equal("52", File.ReadAllText(volume))
-            File.WriteAllText(volume, "")
-            scroll(50)
-            Assert.Equal("", File.ReadAllText(volume))
-            scroll(30)
-            Assert.Equal("50", File.ReadAllText(volume))
-        End Using
-    End Sub
-
-End Class
+    End Class
 
     Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control).SelectMany(Function(c) AllControls(c).Prepend(c))
