@@ -43,6 +43,14 @@ Public Class Form1Tests
         End While
     End Sub
 
+    ' Form1 at rest: both buttons show their first captions and can be pressed.
+    Private Shared Sub AssertAtRest(form As Form1)
+        Assert.Equal("● Запись", form.Button1.Text)
+        Assert.Equal("► Воспроизведение", form.Button2.Text)
+        Assert.True(form.Button1.Enabled)
+        Assert.True(form.Button2.Enabled)
+    End Sub
+
     <Fact>
     Sub StartMakesForm1WithItsResources()
         Dim form As Form = New Start().MakeMainForm()
@@ -51,7 +59,7 @@ Public Class Form1Tests
         Application.DoEvents()
         Assert.NotNull(form.BackgroundImage)
         Assert.Equal(16, form.Icon.Width)
-        Assert.Equal("● Запись", CType(form, Form1).Button1.Text)
+        AssertAtRest(form)
         form.Close()
     End Sub
 
@@ -72,8 +80,7 @@ Public Class Form1Tests
             Pump(1000)
             form.Button1.PerformClick()
             Pump(300)
-            Assert.Equal("● Запись", form.Button1.Text)
-            Assert.True(form.Button2.Enabled)
+            AssertAtRest(form)
         End Using
         Using reader As New WaveFileReader(wav)
             Assert.Equal(New WaveFormat(44100, 16, 1), reader.WaveFormat)
@@ -94,8 +101,7 @@ Public Class Form1Tests
             form.Button1.PerformClick()
             Pump(300)
             Assert.False(File.Exists(wav))
-            Assert.Equal("● Запись", form.Button1.Text)
-            Assert.True(form.Button2.Enabled)
+            AssertAtRest(form)
         End Using
     End Sub
 
@@ -119,8 +125,7 @@ Public Class Form1Tests
                 Pump(100)
             End While
             form.Button2.PerformClick()
-            Assert.Equal("► Воспроизведение", form.Button2.Text)
-            Assert.True(form.Button1.Enabled)
+            AssertAtRest(form)
         End Using
         Dim heard = File.ReadAllBytes(speaker)
         Assert.NotEmpty(heard)
@@ -137,8 +142,7 @@ Public Class Form1Tests
             form.Button2.PerformClick()
             Pump(500)
             Assert.Equal(0, New FileInfo(speaker).Length)
-            Assert.Equal("► Воспроизведение", form.Button2.Text)
-            Assert.True(form.Button1.Enabled)
+            AssertAtRest(form)
         End Using
     End Sub
 
