@@ -74,6 +74,13 @@ Public Class Form1
         End If
         Record = False
     End Sub
+    Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        If Record = True Then
+            ' Closing mid-recording stops the device and finishes the WAV header lengths.
+            Wave.Dispose()
+            Writer.Close()
+        End If
+    End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         If Play = True Then
@@ -101,10 +108,10 @@ Public Class Form1
             If VScrollBar1.Value > VScroll1 Then
                 ' Each Scroll event sends one step up or down by comparing with the previous
                 ' value, however far the slider moved.
-                SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_UP))
+                SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_DOWN))
             End If
             If VScrollBar1.Value < VScroll1 Then
-                SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_DOWN))
+                SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_UP))
             End If
         End If
         VScroll1 = VScrollBar1.Value

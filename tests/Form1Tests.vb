@@ -63,8 +63,10 @@ Public Class Form1Tests
         form.Close()
     End Sub
 
-    <Fact>
-    Sub RecordingWritesWhatTheMicrophoneHears()
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Sub RecordingWritesWhatTheMicrophoneHears(closeWhileRecording As Boolean)
         Dim heard = Enumerable.Range(0, 400000).Select(Function(i) CByte(i Mod 251)).ToArray()
         Dim mic = Path.GetTempFileName()
         File.WriteAllBytes(mic, heard)
@@ -78,9 +80,13 @@ Public Class Form1Tests
             Assert.Equal("■ Стоп", form.Button1.Text)
             Assert.False(form.Button2.Enabled)
             Pump(1000)
-            form.Button1.PerformClick()
-            Pump(300)
-            AssertAtRest(form)
+            If closeWhileRecording Then
+                form.Close()
+            Else
+                form.Button1.PerformClick()
+                Pump(300)
+                AssertAtRest(form)
+            End If
         End Using
         Using reader As New WaveFileReader(wav)
             Assert.Equal(New WaveFormat(44100, 16, 1), reader.WaveFormat)
@@ -161,7 +167,7 @@ Public Class Form1Tests
             scroll(40)
             Assert.Equal("", File.ReadAllText(volume))
             scroll(50)
-            Assert.Equal("52", File.ReadAllText(volume))
+            Assert.Equal("48", File.ReadAllText(volume))
             File.WriteAllText(volume, "")
             scroll(50)
             Assert.Equal("", File.ReadAllText(volume))
