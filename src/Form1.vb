@@ -18,7 +18,7 @@ Public Class Form1
     Const APPCOMMAND_VOLUME_UP = &HA0000
     Const APPCOMMAND_VOLUME_DOWN = &H90000
     Const WM_APPCOMMAND = &H319
-    Dim VScroll1 As Integer = 0
+    Dim LastScrollValue As Integer = 0
     Dim Count As Integer = 0
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -105,16 +105,16 @@ Public Class Form1
         ' The first Scroll event only records a baseline value, so no volume step is sent until
         ' the slider moves again.
         If Count = 1 Then
-            If VScrollBar1.Value > VScroll1 Then
+            If VScrollBar1.Value > LastScrollValue Then
                 ' Each Scroll event sends one step up or down by comparing with the previous
                 ' value, however far the slider moved.
                 SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_DOWN))
             End If
-            If VScrollBar1.Value < VScroll1 Then
+            If VScrollBar1.Value < LastScrollValue Then
                 SendMessageW(Me.Handle, WM_APPCOMMAND, Me.Handle, New IntPtr(APPCOMMAND_VOLUME_UP))
             End If
         End If
-        VScroll1 = VScrollBar1.Value
+        LastScrollValue = VScrollBar1.Value
         Count = 1
     End Sub
 
